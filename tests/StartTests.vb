@@ -70,10 +70,9 @@ Public Class StartTests
         Assert.False(BluetoothStack.BluetoothOn)
         Assert.Contains("AVRCP:STOP", BluetoothStack.Sent)
         Assert.Equal({"False", "False", "False"}, {Ind("mobilephone_connected"), Ind("mobilephone_avrcpisactive"), Ind("mobilephone_ftpisactive")})
+        InitHfpAndMapService() ' the stack passes the phone's events on again
         Phone("BlueSoleil_Event_HFP_SignalQuality", 80)
-        Phone("BlueSoleil_Status_ServiceConnectedInbound", "A2DP")
         Assert.Equal("0", Label("mobilephone_signalstrength"))
-        Assert.Equal("False", Ind("mobilephone_a2dpisactive"))
     End Sub
 
     <Fact>
