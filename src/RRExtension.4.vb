@@ -238,13 +238,9 @@ Partial Public Class RRExtension
     ''' Returns exactly "32 Bits" or "64 Bits", so code that tests the result must use these texts.
     ''' </summary>
     Public Function GetOSArchitecture() As String
-        ' The variable comes from the environment of the running process, so the answer is
-        ' whatever this process is shown.
-        Dim pa As String = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
-        ' Only the first three characters are compared, ignoring case, so "x86" and "X86" give "32
-        ' Bits". Any other value, such as "AMD64", "ARM64" or "IA64", gives "64 Bits". A missing
-        ' or empty variable also counts as 32 bits, so this never returns Nothing.
-        Return If(String.IsNullOrEmpty(pa) OrElse String.Compare(pa, 0, "x86", 0, 3, True) = 0, "32 Bits", "64 Bits")
+        ' The operating system is asked, not the process, so a 32-bit process on a 64-bit system
+        ' still gets "64 Bits".
+        Return If(System.Environment.Is64BitOperatingSystem, "64 Bits", "32 Bits")
     End Function
 
 End Class

@@ -232,6 +232,8 @@ Partial Public Class RRExtension
                 SDK.RRlog("MOBILEPHONE BackgroundWorker Canceled")
                 ToLog("MOBILEPHONE BackgroundWorker Canceled")
             ElseIf e.Error IsNot Nothing Then
+                SDK.RRlog("MOBILEPHONE BackgroundWorker Error: " & e.Error.Message)
+                ToLog("MOBILEPHONE BackgroundWorker Error: " & e.Error.Message)
             Else
                 SDK.RRlog("MOBILEPHONE is Ready :-)")
                 ToLog("MOBILEPHONE is Ready :-)")

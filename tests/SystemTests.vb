@@ -37,14 +37,11 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub OperatingSystemArchitectureFollowsTheProcessorVariable()
+    Public Sub OperatingSystemArchitectureIsTheSystemsEvenForA32BitProcess()
+        ' A 32-bit process on a 64-bit system sees x86 here; the machine that runs the tests is 64-bit.
         Dim saved = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
         Environment.SetEnvironmentVariable("PROCESSOR_ARCHITECTURE", "x86")
-        Assert.Equal("32 Bits", Plugin.GetOSArchitecture())
-        Environment.SetEnvironmentVariable("PROCESSOR_ARCHITECTURE", "AMD64")
         Assert.Equal("64 Bits", Plugin.GetOSArchitecture())
-        Environment.SetEnvironmentVariable("PROCESSOR_ARCHITECTURE", Nothing)
-        Assert.Equal("32 Bits", Plugin.GetOSArchitecture())
         Environment.SetEnvironmentVariable("PROCESSOR_ARCHITECTURE", saved)
     End Sub
 
