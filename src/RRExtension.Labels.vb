@@ -14,7 +14,6 @@ Partial Public Class RRExtension
 
         ' Starts empty so that a label not listed below returns "" instead of Nothing.
         Dim RetStr As String = ""
-        Dim Message As Integer
 
         ' LCase makes matching case-insensitive, so every Case key below must be written in lower
         ' case or it can never match.
@@ -28,7 +27,7 @@ Partial Public Class RRExtension
             '-------------------------------------------------------------------
             Case "mobilephone_dialbox" : RetStr = dialNumber
             ' Reports the digit count as text, e.g. a dial box holding "0612" gives "4".
-            Case "mobilephone_dialboxlenght" : Message = dialNumber.Length : RetStr = Message.ToString
+            Case "mobilephone_dialboxlenght" : RetStr = dialNumber.Length.ToString
             '-------------------------------------------------------------------
             Case "mobilephone_manufacturer" : RetStr = hfpManufacturerNameParsed
             Case "mobilephone_model" : RetStr = hfpModelName

@@ -210,8 +210,6 @@ Partial Public Class RRExtension
     ''' This runs on the worker thread. InitHfpAndMapService is called only while HFP is not active.
     ''' </summary>
     Private Sub bgw_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
-        Dim worker As BackgroundWorker = DirectCast(sender, BackgroundWorker)
-
         If Not hfpIsActive Then
             SDK.RRlog("BackroundWorker run InitHfpAndMapService()")
             ToLog("BackroundWorker run InitHfpAndMapService()")
